@@ -15,7 +15,7 @@ Public Class clsGame
     ''' or pad Y calls startme.
     ''' </summary>
     Private bover As Boolean = True
-    Private game As Game
+    Private game As Microsoft.Xna.Framework.Game
     Private input As Nuclex.Input.InputManager
     Private scale As Single = 0.1F
     Private introtate As Single = 3.0F
@@ -38,7 +38,7 @@ Public Class clsGame
     Private mymenu As clsmenu
     Public bmplayer As Boolean = False
 
-    Public Sub New(ByVal game_ As Game)
+    Public Sub New(ByVal game_ As Microsoft.Xna.Framework.Game)
 
 
         MyBase.New()
@@ -240,7 +240,7 @@ Public Class clsGame
 
         'test collision mur
 
-        If pos_voiture2.X >= game.GraphicsDevice.Viewport.Width - (tx_voiture2.Width * scale) Then
+        If pos_voiture2.X > game.GraphicsDevice.Viewport.Width - (tx_voiture2.Width * scale) Then
             pos_voiture2.X = game.GraphicsDevice.Viewport.Width - 40
             intstep2 = 0
         End If
@@ -373,7 +373,7 @@ Public Class clsGame
         'test collision mur
 
 
-        If voiture._Position.X >= game.GraphicsDevice.Viewport.Width - (voiture._Texture.Width * scale) Then
+        If voiture._Position.X > game.GraphicsDevice.Viewport.Width - (voiture._Texture.Width * scale) Then
             voiture._Position.X = game.GraphicsDevice.Viewport.Width - 40
             voiture._speed = 0
         End If

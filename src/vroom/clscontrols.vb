@@ -10,11 +10,11 @@ Namespace vroom
 Public Class clscontrols
     Inherits screen
 
-    Private game As Game
+    Private game As Microsoft.Xna.Framework.Game
     Private font1 As SpriteFont
     Private mymenu As clsmenu
 
-    Public Sub New(ByVal game_ As Game)
+    Public Sub New(ByVal game_ As Microsoft.Xna.Framework.Game)
 
         game = game_
         Me.IsPopup = True

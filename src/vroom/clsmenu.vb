@@ -6,13 +6,13 @@ Namespace vroom
 Public Class clsmenu
 	Inherits screen
 	
-	Dim game As Game
+	Dim game As Microsoft.Xna.Framework.Game
 	Dim font1 As SpriteFont
 	Dim mygame As clsGame
 	Dim mycontrols As clscontrols
 	Dim tx_background As Texture2D
 	
-	Public Sub New(game_ As Game)
+	Public Sub New(game_ As Microsoft.Xna.Framework.Game)
 		game = game_
 		' As a popup it lets the manager keep updating and drawing the screens beneath it.
 		IsPopup = True

@@ -4,7 +4,7 @@ Imports Microsoft.Xna.Framework.Graphics
 Namespace vroom
 Public Class screenmanager
 	Implements IScreenManager, IUpdateable, IDrawable
-	Public Game As Game
+	Public Game As Microsoft.Xna.Framework.Game
 	Public SpriteBatch As SpriteBatch
     Dim screens As New List(Of screen)()
     Dim screensToDraw As Stack(Of screen)
@@ -14,7 +14,7 @@ Public Class screenmanager
     ' The constructor creates the screen manager and
     ' loads any resources
     '
-    Public Sub New(ByVal game_ As Game)
+    Public Sub New(ByVal game_ As Microsoft.Xna.Framework.Game)
         Game = game_
         ' The graphics device must already exist when the manager is built.
         SpriteBatch = New SpriteBatch(game_.GraphicsDevice)
