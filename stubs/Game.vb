@@ -24,14 +24,7 @@ Public Class Game
     Public ReadOnly Property Content As New ContentManager()
     Public ReadOnly Property Services As New GameServiceContainer()
     Public ReadOnly Property Components As GameComponentCollection
-    Public Property GraphicsDevice As GraphicsDevice
-        Get
-            Return form.Device
-        End Get
-        Private Set(value As GraphicsDevice)
-            form.Device = value
-        End Set
-    End Property
+    Public ReadOnly Property GraphicsDevice As GraphicsDevice
 
     Public Sub New()
         Window = New GameWindow(form)
@@ -44,7 +37,8 @@ Public Class Game
     ''' </summary>
     Public Sub Run()
         form.ClientSize = New Size(GraphicsManager.PreferredBackBufferWidth, GraphicsManager.PreferredBackBufferHeight)
-        GraphicsDevice = New GraphicsDevice(form.ClientSize.Width, form.ClientSize.Height)
+        _GraphicsDevice = New GraphicsDevice(form.ClientSize.Width, form.ClientSize.Height)
+        form.Device = _GraphicsDevice
         Initialize()
         initialized = True
         timer = New Timer() With {.Interval = 16}

@@ -27,6 +27,15 @@ Public Class JobTests
         Return race
     End Function
 
+    ''' <summary>
+    ''' F10 replaces the screen with a new menu, the one screen left.
+    ''' </summary>
+    Private Shared Sub F10GivesANewMenu(run As RunningGame, first As vroom.screen)
+        run.Hold(Keys.F10, Function() TypeOf run.Top Is clsmenu AndAlso run.Screens.Count = 1)
+        Assert.NotSame(first, run.Top)
+        Assert.Equal("Menu", run.Title)
+    End Sub
+
     <Fact>
     Public Sub J01_StartShowsTheMenu()
         Using run As New RunningGame()
@@ -160,9 +169,7 @@ Public Class JobTests
         Using run As New RunningGame()
             Dim menu As vroom.screen = run.Top
             StartRace(run, Keys.F1)
-            run.Hold(Keys.F10, Function() TypeOf run.Top Is clsmenu AndAlso run.Screens.Count = 1)
-            Assert.NotSame(menu, run.Top)
-            Assert.Equal("Menu", run.Title)
+            F10GivesANewMenu(run, menu)
         End Using
     End Sub
 
@@ -172,9 +179,7 @@ Public Class JobTests
             Dim menu As vroom.screen = run.Top
             run.Hold(Keys.F5, Function() TypeOf run.Top Is clscontrols AndAlso run.Screens.Count = 1)
             Assert.Equal("Controls", run.Title)
-            run.Hold(Keys.F10, Function() TypeOf run.Top Is clsmenu AndAlso run.Screens.Count = 1)
-            Assert.NotSame(menu, run.Top)
-            Assert.Equal("Menu", run.Title)
+            F10GivesANewMenu(run, menu)
         End Using
     End Sub
 
