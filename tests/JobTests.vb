@@ -18,16 +18,6 @@ Public Class JobTests
     End Function
 
     ''' <summary>
-    ''' F1 (or F2) in the menu, then F3: the race runs.
-    ''' </summary>
-    Private Shared Function StartRace(run As RunningGame, key As Keys) As clsGame
-        run.Hold(key, Function() TypeOf run.Top Is clsGame)
-        Dim race As clsGame = CType(run.Top, clsGame)
-        run.Hold(Keys.F3, Function() Not CBool(RunningGame.Field(race, "bover")))
-        Return race
-    End Function
-
-    ''' <summary>
     ''' F10 replaces the screen with a new menu, the one screen left.
     ''' </summary>
     Private Shared Sub F10GivesANewMenu(run As RunningGame, first As vroom.screen)
@@ -76,7 +66,7 @@ Public Class JobTests
     <Fact>
     Public Sub J03_TwoPlayerRaceDrivesTheBlueCarWithZQSD()
         Using run As New RunningGame()
-            Dim race As clsGame = StartRace(run, Keys.F2)
+            Dim race As clsGame = run.StartRace(Keys.F2)
             Assert.True(race.bmplayer)
             Dim start As Vector2 = run.OnUI(Function() CType(RunningGame.Field(race, "pos_voiture2"), Vector2))
             Assert.Equal(New Vector2(mdlcircuit.startx, mdlcircuit.starty + 10), start)
@@ -89,15 +79,14 @@ Public Class JobTests
 
     <Fact>
     Public Sub J04_FinishedLapSavesTheScoreAndYesGivesTheNextTrack()
-        Dim scores As String = Path.Combine(Application.StartupPath, "scores.txt")
-        Dim before As Integer = If(File.Exists(scores), File.ReadAllLines(scores).Length, 0)
+        Dim before As Integer = If(File.Exists(RunningGame.Scores), File.ReadAllLines(RunningGame.Scores).Length, 0)
         Using run As New RunningGame()
-            Dim race As clsGame = StartRace(run, Keys.F1)
+            Dim race As clsGame = run.StartRace(Keys.F1)
             Dim voiture As clscar = Car(race)
             run.OnUI(Sub() voiture._Position = New Vector2(mdlcircuit.rcline.X + 5, mdlcircuit.rcline.Y + 30))
             run.Answer(DialogResult.Yes)
 
-            Dim lines As String() = File.ReadAllLines(scores)
+            Dim lines As String() = File.ReadAllLines(RunningGame.Scores)
             Assert.Equal(before + 1, lines.Length)
             Dim fields As String() = lines.Last().Split(";"c)
             Assert.Equal({"player1", "1"}, {fields(0), fields(2)})
@@ -124,7 +113,7 @@ Public Class JobTests
                          Dim background As Texture2D = run.Game.Content.Load(Of Texture2D)("xnb\background1")
                          background.SetData(Enumerable.Repeat(Color.Black, background.Width * background.Height).ToArray())
                      End Sub)
-            Dim race As clsGame = StartRace(run, Keys.F1)
+            Dim race As clsGame = run.StartRace(Keys.F1)
             Dim voiture As clscar = Car(race)
             run.Hold(Keys.Up, Function() voiture._Position.X > mdlcircuit.startx + 2)
             Assert.Equal(0.5F, run.OnUI(Function() voiture._speed))
@@ -134,7 +123,7 @@ Public Class JobTests
     <Fact>
     Public Sub J06_AtTheWallsTheCarIsPutBackAndStops()
         Using run As New RunningGame()
-            Dim voiture As clscar = Car(StartRace(run, Keys.F1))
+            Dim voiture As clscar = Car(run.StartRace(Keys.F1))
             run.OnUI(Sub()
                          voiture._Position = New Vector2(799, 250)
                          voiture._speed = 2
@@ -155,7 +144,7 @@ Public Class JobTests
     <Fact>
     Public Sub J07_TheEngineSoundsWhileTheCarMoves()
         Using run As New RunningGame()
-            Dim race As clsGame = StartRace(run, Keys.F1)
+            Dim race As clsGame = run.StartRace(Keys.F1)
             Dim engine As SoundEffectInstance = CType(RunningGame.Field(race, "accelereinstance"), SoundEffectInstance)
             run.Hold(Keys.Up, Function() engine.State = SoundState.Playing)
             Assert.Equal(0.75F, run.OnUI(Function() engine.Volume))
@@ -168,7 +157,7 @@ Public Class JobTests
     Public Sub J08_F10InARaceGoesBackToANewMenu()
         Using run As New RunningGame()
             Dim menu As vroom.screen = run.Top
-            StartRace(run, Keys.F1)
+            run.StartRace(Keys.F1)
             F10GivesANewMenu(run, menu)
         End Using
     End Sub
@@ -195,7 +184,7 @@ Public Class JobTests
     <Fact>
     Public Sub J11_PadsAreReadThroughOneInputManager()
         Using run As New RunningGame()
-            Dim race As clsGame = StartRace(run, Keys.F1)
+            Dim race As clsGame = run.StartRace(Keys.F1)
             Dim manager As Nuclex.Input.InputManager = CType(RunningGame.Field(race, "input"), Nuclex.Input.InputManager)
             Assert.Same(manager, run.Game.Services.GetService(GetType(Nuclex.Input.IInputService)))
             Assert.Equal(Input.ButtonState.Released, manager.GetGamePad(Nuclex.Input.ExtendedPlayerIndex.Five).GetState().Buttons.Y)

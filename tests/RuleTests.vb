@@ -81,11 +81,8 @@ Public Class RuleTests
 
     <Fact>
     Public Sub PlayerTwoFinishingTrack8GoesToTrack1WithTheLapInSeconds()
-        Dim scores As String = Path.Combine(Application.StartupPath, "scores.txt")
         Using run As New RunningGame()
-            run.Hold(Keys.F2, Function() TypeOf run.Top Is clsGame)
-            Dim race As clsGame = CType(run.Top, clsGame)
-            run.Hold(Keys.F3, Function() Not CBool(RunningGame.Field(race, "bover")))
+            Dim race As clsGame = run.StartRace(Keys.F2)
             run.OnUI(Sub()
                          RunningGame.SetField(race, "track", 8)
                          RunningGame.SetField(race, "start", Environment.TickCount - 2500)
@@ -93,7 +90,7 @@ Public Class RuleTests
                      End Sub)
             run.Answer(DialogResult.Yes)
 
-            Dim fields As String() = File.ReadAllLines(scores).Last().Split(";"c)
+            Dim fields As String() = File.ReadAllLines(RunningGame.Scores).Last().Split(";"c)
             Assert.Equal({"player2", "8"}, {fields(0), fields(2)})
             Assert.InRange(Single.Parse(fields(3)), 2.5F, 4.0F)
             run.WaitFor(Function() CInt(RunningGame.Field(race, "track")) = 1)

@@ -11,6 +11,11 @@ Imports XNA_BASE1.vroom
 Friend NotInheritable Class RunningGame
     Implements IDisposable
 
+    ''' <summary>
+    ''' Where the program appends its lap lines: scores.txt in its folder.
+    ''' </summary>
+    Friend Shared ReadOnly Scores As String = IO.Path.Combine(Application.StartupPath, "scores.txt")
+
     Friend Game As clsmain
     Friend Window As Form
     Private ReadOnly gameLoop As Thread
@@ -101,6 +106,16 @@ Friend NotInheritable Class RunningGame
             Release(key)
         End Try
     End Sub
+
+    ''' <summary>
+    ''' F1 (or F2) in the menu, then F3: the race runs.
+    ''' </summary>
+    Friend Function StartRace(key As Keys) As clsGame
+        Hold(key, Function() TypeOf Top Is clsGame)
+        Dim race As clsGame = CType(Top, clsGame)
+        Hold(Keys.F3, Function() Not CBool(Field(race, "bover")))
+        Return race
+    End Function
 
     ''' <summary>
     ''' Waits for the game's message box and gives it the answer.
