@@ -111,7 +111,8 @@ Public Class Game
     End Sub
 
     ''' <summary>
-    ''' Stops the lap without touching start. The next F1 stamps a new start time.
+    ''' Stops the lap and pauses the engine sound without touching start. The next F1 stamps a
+    ''' new start time.
     ''' </summary>
     Private Sub over()
         pos_voiture.X = startx
@@ -119,6 +120,7 @@ Public Class Game
         Rotate_voiture = 0
         intstep = 0
         bover = True
+        If accelereinstance.State = SoundState.Playing Then accelereinstance.Pause()
     End Sub
 
     ''' <summary>
@@ -246,7 +248,8 @@ Public Class Game
             ' Reads the pixel as one packed 32-bit value. For a Color texture, opaque white
             ' reads as -1 and passes, while opaque black reads as -16777216 and counts as a
             ' hit.
-            tx_background.GetData(0, New Rectangle(pos_voiture.X, pos_voiture.Y, 1, 1), pixelV, 0, 1)
+            ' Int keeps the pixel inside the texture, where rounding could reach its width or height.
+            tx_background.GetData(0, New Rectangle(Int(pos_voiture.X), Int(pos_voiture.Y), 1, 1), pixelV, 0, 1)
             If pixelV(0) * -1 > 1000 Then
                 klaxon.Play()
                 ' Speed drops to 0.5 rather than zero, so the car can still crawl off the bad
@@ -295,7 +298,7 @@ Public Class Game
         Dim origine As Vector2
         Dim rctexture As Texture2D
         Dim rc_voiture As Rectangle
-        Dim texline As Texture2D
+        Static texline As Texture2D
 
         GraphicsDevice.Clear(Color.Black)
 
@@ -304,9 +307,11 @@ Public Class Game
         ' centre.
         origine = New Vector2(tx_voiture.Width / 2, tx_voiture.Height / 2)
 
-        ' rc pour la ligne de départ
-        texline = New Texture2D(GraphicsDevice, 1, 1, False, SurfaceFormat.Color)
-        texline.SetData(Of Color)(New Color() {Color.White})
+        ' rc pour la ligne de départ, made on the first draw and kept for the next ones
+        If texline Is Nothing Then
+            texline = New Texture2D(GraphicsDevice, 1, 1, False, SurfaceFormat.Color)
+            texline.SetData(Of Color)(New Color() {Color.White})
+        End If
 
         spriteBatch.Begin(SpriteSortMode.Deferred, BlendState.AlphaBlend)
         ' draw le background
@@ -314,6 +319,7 @@ Public Class Game
 
         spriteBatch.DrawString(font1, msg1, New Vector2(windowx, windowy), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
         spriteBatch.DrawString(font1, "Track: " + track.ToString, New Vector2(windowx, windowy + 20), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
+        spriteBatch.DrawString(font1, msg2, New Vector2(windowx, windowy + 40), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
         ' The 1x1 white texture is stretched over rcline to paint the line as a solid box.
         spriteBatch.Draw(texline, rcline, Color.White)
         spriteBatch.Draw(tx_voiture, pos_voiture, Nothing, Color.White, MathHelper.ToRadians(Rotate_voiture), origine, scale, SpriteEffects.None, 0)

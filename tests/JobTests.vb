@@ -83,7 +83,12 @@ Public Class JobTests
         Using run As New RunningGame()
             Dim race As clsGame = run.StartRace(Keys.F1)
             Dim voiture As clscar = Car(race)
-            run.OnUI(Sub() voiture._Position = New Vector2(mdlcircuit.rcline.X + 5, mdlcircuit.rcline.Y + 30))
+            Dim engine As SoundEffectInstance = CType(RunningGame.Field(race, "accelereinstance"), SoundEffectInstance)
+            ' Driven into the box, with the engine running.
+            run.OnUI(Sub()
+                         voiture._Position = New Vector2(mdlcircuit.rcline.X + 5, mdlcircuit.rcline.Y + 30)
+                         voiture._speed = 1
+                     End Sub)
             run.Answer(DialogResult.Yes)
 
             Dim lines As String() = File.ReadAllLines(RunningGame.Scores)
@@ -96,6 +101,7 @@ Public Class JobTests
                          Assert.Equal(mdlcircuit.rcline, CType(RunningGame.Field(race, "rcline"), Rectangle))
                          Assert.Same(run.Game.Content.Load(Of Texture2D)("xnb\background2"), RunningGame.Field(race, "tx_background"))
                          Assert.True(CBool(RunningGame.Field(race, "bover")))
+                         Assert.Equal(SoundState.Paused, engine.State)
                      End Sub)
 
             ' No ends the program.
@@ -157,8 +163,12 @@ Public Class JobTests
     Public Sub J08_F10InARaceGoesBackToANewMenu()
         Using run As New RunningGame()
             Dim menu As vroom.screen = run.Top
-            run.StartRace(Keys.F1)
+            Dim race As clsGame = run.StartRace(Keys.F1)
+            Dim engine As SoundEffectInstance = CType(RunningGame.Field(race, "accelereinstance"), SoundEffectInstance)
+            run.Hold(Keys.Up, Function() engine.State = SoundState.Playing)
             F10GivesANewMenu(run, menu)
+            ' The engine of the closed race is paused.
+            Assert.Equal(SoundState.Paused, run.OnUI(Function() engine.State))
         End Using
     End Sub
 

@@ -97,12 +97,13 @@ Public Class clsGame
     End Sub
 
     ''' <summary>
-    ''' Stops the race and puts both cars back on the start; start is left unchanged so the lap time
-    ''' can still be read from it.
+    ''' Stops the race, pauses the engine sound and puts both cars back on the start; start is left
+    ''' unchanged so the lap time can still be read from it.
     ''' </summary>
     Private Sub end_track()
         resetme()
         bover = True
+        If accelereinstance.State = SoundState.Playing Then accelereinstance.Pause()
 
     End Sub
 
@@ -424,6 +425,8 @@ Public Class clsGame
 
                 mymenu = New clsmenu(game)
                 ScreenManager.ShowScreen(mymenu)
+                ' Stops the race, so its engine sound does not go on under the menu.
+                end_track()
                 Me.Close()
 
             End If
@@ -471,13 +474,16 @@ Public Class clsGame
 
         game.GraphicsDevice.Clear(Color.Black)
 
-        Dim tx_line As Texture2D
+        Static tx_line As Texture2D
         ' Texture centre as origin, so player 2 rotates about its centre and pos_voiture2 is that
         ' centre.
         Dim pos As Vector2 = New Vector2(tx_voiture2.Width / 2, tx_voiture2.Height / 2)
-        ' 1x1 white texture stretched over rcline to show the finish line.
-        tx_line = New Texture2D(game.GraphicsDevice, 1, 1, False, SurfaceFormat.Color)
-        tx_line.SetData(New Color() {Color.White})
+        ' 1x1 white texture stretched over rcline to show the finish line, made on the first draw
+        ' and kept for the next ones.
+        If tx_line Is Nothing Then
+            tx_line = New Texture2D(game.GraphicsDevice, 1, 1, False, SurfaceFormat.Color)
+            tx_line.SetData(New Color() {Color.White})
+        End If
 
         DrawBackGround()
 
