@@ -17,6 +17,10 @@ Public Class JobTests
         Return CType(RunningGame.Field(race, "voiture"), clscar)
     End Function
 
+    Private Shared Function EngineSound(race As clsGame) As SoundEffectInstance
+        Return CType(RunningGame.Field(race, "accelereinstance"), SoundEffectInstance)
+    End Function
+
     ''' <summary>
     ''' F10 replaces the screen with a new menu, the one screen left.
     ''' </summary>
@@ -83,7 +87,7 @@ Public Class JobTests
         Using run As New RunningGame()
             Dim race As clsGame = run.StartRace(Keys.F1)
             Dim voiture As clscar = Car(race)
-            Dim engine As SoundEffectInstance = CType(RunningGame.Field(race, "accelereinstance"), SoundEffectInstance)
+            Dim engine As SoundEffectInstance = EngineSound(race)
             ' Driven into the box, with the engine running.
             run.OnUI(Sub()
                          voiture._Position = New Vector2(mdlcircuit.rcline.X + 5, mdlcircuit.rcline.Y + 30)
@@ -151,7 +155,7 @@ Public Class JobTests
     Public Sub J07_TheEngineSoundsWhileTheCarMoves()
         Using run As New RunningGame()
             Dim race As clsGame = run.StartRace(Keys.F1)
-            Dim engine As SoundEffectInstance = CType(RunningGame.Field(race, "accelereinstance"), SoundEffectInstance)
+            Dim engine As SoundEffectInstance = EngineSound(race)
             run.Hold(Keys.Up, Function() engine.State = SoundState.Playing)
             Assert.Equal(0.75F, run.OnUI(Function() engine.Volume))
             Assert.True(run.OnUI(Function() engine.IsLooped))
@@ -164,7 +168,7 @@ Public Class JobTests
         Using run As New RunningGame()
             Dim menu As vroom.screen = run.Top
             Dim race As clsGame = run.StartRace(Keys.F1)
-            Dim engine As SoundEffectInstance = CType(RunningGame.Field(race, "accelereinstance"), SoundEffectInstance)
+            Dim engine As SoundEffectInstance = EngineSound(race)
             run.Hold(Keys.Up, Function() engine.State = SoundState.Playing)
             F10GivesANewMenu(run, menu)
             ' The engine of the closed race is paused.
