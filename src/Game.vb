@@ -337,7 +337,7 @@ Public Class Game
 
         largeur_voiture = tx_voiture.Width * scale
         hauteur_voiture = tx_voiture.Height * scale
-        Dim rc_A1 As Rectangle = New Rectangle(x_voiture, y_voiture, largeur_voiture, hauteur_voiture)
+        Dim rc_voiture As Rectangle = New Rectangle(x_voiture, y_voiture, largeur_voiture, hauteur_voiture)
 
         Dim rgb_voiture((tx_voiture.Height * tx_voiture.Width) - 1) As Color
         tx_voiture.GetData(rgb_voiture)
@@ -346,7 +346,7 @@ Public Class Game
         Dim rgb_background((tx_background.Height * tx_background.Width) - 1) As Color
         tx_background.GetData(rgb_background)
 
-        If IntersectPixels(rc_A1, rgb_voiture, rc_background, rgb_background) Then
+        If IntersectPixels(rc_voiture, rgb_voiture, rc_background, rgb_background) Then
             msg1 = "NOK " & CInt(pos_voiture.X) & "," & CInt(pos_voiture.Y) & "," & Rotate_voiture.ToString
         Else
             msg1 = "ok " & CInt(pos_voiture.X) & "," & CInt(pos_voiture.Y) & "," & Rotate_voiture.ToString

@@ -148,7 +148,7 @@ Public Class clsGame
 
         Dim keystate As KeyboardState = Keyboard.GetState()
         Dim mousestate As MouseState = Mouse.GetState
-        Dim scores(1) As Integer
+        Dim pixelV(1) As Integer
 
         ' Player 2 moves with last update's speed, before this update's keys change it.
         If bover = True Then Return
@@ -267,10 +267,10 @@ Public Class clsGame
         If pos_voiture2.X >= 0 And pos_voiture2.X < Me.tx_background.Width And _
            pos_voiture2.Y >= 0 And pos_voiture2.Y < Me.tx_background.Height Then
 
-            Me.tx_background.GetData(Of Integer)(0, New Rectangle(pos_voiture2.X, pos_voiture2.Y, 1, 1), scores, 0, 1)
+            Me.tx_background.GetData(Of Integer)(0, New Rectangle(pos_voiture2.X, pos_voiture2.Y, 1, 1), pixelV, 0, 1)
             ' Off-road test: the texel is read as a signed packed Integer, and any value below
             ' -1000 sets speed to 0.5, even when the car was slower.
-            If scores(0) * (-1) > 1000 Then
+            If pixelV(0) * (-1) > 1000 Then
                 intstep2 = 0.5
             End If
         End If
@@ -286,7 +286,7 @@ Public Class clsGame
 
         Dim keystate As KeyboardState = Keyboard.GetState()
         Dim mousestate As MouseState = Mouse.GetState
-        Dim scores(1) As Integer
+        Dim pixelV(1) As Integer
 
         If bover = True Then Return
 
@@ -398,9 +398,9 @@ Public Class clsGame
         If voiture._Position.X >= 0 And voiture._Position.X < Me.tx_background.Width And _
            voiture._Position.Y >= 0 And voiture._Position.Y < Me.tx_background.Height Then
 
-            Me.tx_background.GetData(Of Integer)(0, New Rectangle(voiture._Position.X, voiture._Position.Y, 1, 1), scores, 0, 1)
+            Me.tx_background.GetData(Of Integer)(0, New Rectangle(voiture._Position.X, voiture._Position.Y, 1, 1), pixelV, 0, 1)
 
-            If scores(0) * (-1) > 1000 Then
+            If pixelV(0) * (-1) > 1000 Then
                 voiture._speed = 0.5
             End If
 
@@ -477,7 +477,7 @@ Public Class clsGame
         Static tx_line As Texture2D
         ' Texture centre as origin, so player 2 rotates about its centre and pos_voiture2 is that
         ' centre.
-        Dim pos As Vector2 = New Vector2(tx_voiture2.Width / 2, tx_voiture2.Height / 2)
+        Dim origin As Vector2 = New Vector2(tx_voiture2.Width / 2, tx_voiture2.Height / 2)
         ' 1x1 white texture stretched over rcline to show the finish line, made on the first draw
         ' and kept for the next ones.
         If tx_line Is Nothing Then
@@ -494,7 +494,7 @@ Public Class clsGame
         voiture.Draw(ScreenManager.SpriteBatch)
 
         If bmplayer = True Then
-            ScreenManager.SpriteBatch.Draw(tx_voiture2, pos_voiture2, Nothing, Color.White, MathHelper.ToRadians(Rotate_voiture2), pos, scale, SpriteEffects.None, 0)
+            ScreenManager.SpriteBatch.Draw(tx_voiture2, pos_voiture2, Nothing, Color.White, MathHelper.ToRadians(Rotate_voiture2), origin, scale, SpriteEffects.None, 0)
         End If
 
         MyBase.onDraw(gameTime)
@@ -510,19 +510,19 @@ Public Class clsGame
         Dim h As Integer = CType(voiture._Position.X, Integer)
         Dim v As Integer = CType(voiture._Position.Y, Integer)
         Dim w As Integer = CType(voiture._Texture.Width * scale, Integer)
-        Dim heigh As Integer = CType(voiture._Texture.Height * scale, Integer)
+        Dim height As Integer = CType(voiture._Texture.Height * scale, Integer)
 
-        Dim scores() As Color
-        Dim rect As Rectangle = New Rectangle(h, v, w, heigh)
-        ReDim scores((voiture._Texture.Height * voiture._Texture.Width) - 1)
-        voiture._Texture.GetData(Of Color)(scores)
+        Dim rgb_voiture() As Color
+        Dim rc_voiture As Rectangle = New Rectangle(h, v, w, height)
+        ReDim rgb_voiture((voiture._Texture.Height * voiture._Texture.Width) - 1)
+        voiture._Texture.GetData(Of Color)(rgb_voiture)
 
-        Dim rect2 As Rectangle = New Rectangle(0, 0, Me.tx_background.Width, Me.tx_background.Height)
-        Dim scores2() As Color
-        ReDim scores2((Me.tx_background.Height * Me.tx_background.Width) - 1)
-        Me.tx_background.GetData(Of Color)(scores2)
+        Dim rc_background As Rectangle = New Rectangle(0, 0, Me.tx_background.Width, Me.tx_background.Height)
+        Dim rgb_background() As Color
+        ReDim rgb_background((Me.tx_background.Height * Me.tx_background.Width) - 1)
+        Me.tx_background.GetData(Of Color)(rgb_background)
 
-        If IntersectPixels(rect, scores, rect2, scores2) = True Then
+        If IntersectPixels(rc_voiture, rgb_voiture, rc_background, rgb_background) = True Then
             Me.msg1 = "NOK " & CType(voiture._Position.X, Integer).ToString & "," & CType(voiture._Position.Y, Integer).ToString & "," & voiture._Rotation.ToString
         Else
             Me.msg1 = "ok " & CType(voiture._Position.X, Integer).ToString & "," & CType(voiture._Position.Y, Integer).ToString & "," & voiture._Rotation.ToString
