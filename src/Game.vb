@@ -157,7 +157,6 @@ Public Class Game
 
     Private Sub updateinput(gameTime As GameTime)
         Dim kstate As KeyboardState = Keyboard.GetState()
-        Dim mstate As MouseState = Mouse.GetState()
         Dim pixelV(1) As Integer
 
         If kstate.IsKeyDown(Keys.F1) Then
@@ -267,10 +266,7 @@ Public Class Game
     ''' <param name="gameTime">Provides a snapshot of timing values.</param>
     Protected Overrides Sub Update(gameTime As GameTime)
         ' Allows the game to exit
-        Dim gps As GamePadState = GamePad.GetState(PlayerIndex.One)
-        Dim bts As GamePadButtons = gps.Buttons
-
-        If bts.Back = ButtonState.Pressed Then
+        If GamePad.GetState(PlayerIndex.One).Buttons.Back = ButtonState.Pressed Then
             Me.Exit()
         End If
 
@@ -296,8 +292,6 @@ Public Class Game
     ''' <param name="gameTime">Provides a snapshot of timing values.</param>
     Protected Overrides Sub Draw(gameTime As GameTime)
         Dim origine As Vector2
-        Dim rctexture As Texture2D
-        Dim rc_voiture As Rectangle
         Static texline As Texture2D
 
         GraphicsDevice.Clear(Color.Black)

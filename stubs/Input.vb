@@ -1,5 +1,5 @@
 ' Stand-in for XNA 4.0's Microsoft.Xna.Framework.Input: the keyboard is the keys held in the
-' game's window; there is no mouse or game-pad device, so every pad button reads Released.
+' game's window; there is no game-pad device, so every pad button reads Released.
 Namespace Microsoft.Xna.Framework.Input
 
 Public Class Keyboard
@@ -44,15 +44,6 @@ Public Enum Keys
     F5 = 116
     F10 = 121
 End Enum
-
-Public Class Mouse
-    Public Shared Function GetState() As MouseState
-        Return New MouseState()
-    End Function
-End Class
-
-Public Structure MouseState
-End Structure
 
 Public Class GamePad
     Public Shared Function GetState(playerIndex As PlayerIndex) As GamePadState

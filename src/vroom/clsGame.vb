@@ -90,8 +90,8 @@ Public Class clsGame
     ''' </summary>
     Private Sub MoveEntity2(ByVal speed As Single)
         Dim velocity As New Vector2( _
-             CType(Math.Cos(MathHelper.ToRadians(Me.Rotate_voiture2)), Single), _
-             CType(Math.Sin(MathHelper.ToRadians(Me.Rotate_voiture2)), Single))
+             Math.Cos(MathHelper.ToRadians(Me.Rotate_voiture2)), _
+             Math.Sin(MathHelper.ToRadians(Me.Rotate_voiture2)))
         velocity.Normalize()
         pos_voiture2 += velocity * speed
     End Sub
@@ -147,7 +147,6 @@ Public Class clsGame
     Private Sub updateinput2(ByVal gameTime As GameTime)
 
         Dim keystate As KeyboardState = Keyboard.GetState()
-        Dim mousestate As MouseState = Mouse.GetState
         Dim pixelV(1) As Integer
 
         ' Player 2 moves with last update's speed, before this update's keys change it.
@@ -285,7 +284,6 @@ Public Class clsGame
     Private Sub updateinput(ByVal gameTime As GameTime)
 
         Dim keystate As KeyboardState = Keyboard.GetState()
-        Dim mousestate As MouseState = Mouse.GetState
         Dim pixelV(1) As Integer
 
         If bover = True Then Return
@@ -341,8 +339,8 @@ Public Class clsGame
 
 
         Dim direction As Vector2 = New Vector2( _
-            CType(Math.Cos(MathHelper.ToRadians(voiture._Rotation)), Single), _
-            CType(Math.Sin(MathHelper.ToRadians(voiture._Rotation)), Single))
+            Math.Cos(MathHelper.ToRadians(voiture._Rotation)), _
+            Math.Sin(MathHelper.ToRadians(voiture._Rotation)))
 
         direction.Normalize()
         voiture._Direction = direction

@@ -72,7 +72,7 @@ Public Class clsmenu
 	
 	Private Sub DrawBackGround()
 		Dim fullscreen_ As Rectangle
-		fullscreen_ = New Rectangle(0, 0, (Me.game.GraphicsDevice.Viewport.Width), (Me.game.GraphicsDevice.Viewport.Height))
+		fullscreen_ = New Rectangle(0, 0, Me.game.GraphicsDevice.Viewport.Width, Me.game.GraphicsDevice.Viewport.Height)
 		ScreenManager.SpriteBatch.Draw(tx_background, fullscreen_, Color.White)
 	End Sub
 	
