@@ -311,9 +311,9 @@ Public Class Game
         ' draw le background
         Me.DrawBackGround()
 
-        spriteBatch.DrawString(font1, msg1, New Vector2(windowx, windowy), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
-        spriteBatch.DrawString(font1, "Track: " + track.ToString, New Vector2(windowx, windowy + 20), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
-        spriteBatch.DrawString(font1, msg2, New Vector2(windowx, windowy + 40), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
+        spriteBatch.DrawString(font1, msg1, New Vector2(windowx, windowy), Color.White, 0, Vector2.Zero, 0.75, SpriteEffects.None, 0)
+        spriteBatch.DrawString(font1, "Track: " + track.ToString, New Vector2(windowx, windowy + 20), Color.White, 0, Vector2.Zero, 0.75, SpriteEffects.None, 0)
+        spriteBatch.DrawString(font1, msg2, New Vector2(windowx, windowy + 40), Color.White, 0, Vector2.Zero, 0.75, SpriteEffects.None, 0)
         ' The 1x1 white texture is stretched over rcline to paint the line as a solid box.
         spriteBatch.Draw(texline, rcline, Color.White)
         spriteBatch.Draw(tx_voiture, pos_voiture, Nothing, Color.White, MathHelper.ToRadians(Rotate_voiture), origine, scale, SpriteEffects.None, 0)

@@ -70,7 +70,7 @@ Public Class clsGame
         tx_background = game.Content.Load(Of Texture2D)("xnb\background" & track.ToString)
 
         voiture = New clscar(game.Content.Load(Of Texture2D)("xnb\car_vert"), _
-                      scale, New Vector2(mdlcircuit.startx, mdlcircuit.starty), New Vector2(0, 0), 0, 0)
+                      scale, New Vector2(mdlcircuit.startx, mdlcircuit.starty), Vector2.Zero, 0, 0)
 
 
         tx_voiture2 = game.Content.Load(Of Texture2D)("xnb\car_bleu")
@@ -485,8 +485,8 @@ Public Class clsGame
 
         DrawBackGround()
 
-        ScreenManager.SpriteBatch.DrawString(font1, msg1, New Vector2(mdlcircuit.windowx, mdlcircuit.windowy), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "Track: " & track.ToString, New Vector2(mdlcircuit.windowx, mdlcircuit.windowy + 20), Color.White, 0, New Vector2(0, 0), 0.75, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, msg1, New Vector2(mdlcircuit.windowx, mdlcircuit.windowy), Color.White, 0, Vector2.Zero, 0.75, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Track: " & track.ToString, New Vector2(mdlcircuit.windowx, mdlcircuit.windowy + 20), Color.White, 0, Vector2.Zero, 0.75, SpriteEffects.None, 0)
         ScreenManager.SpriteBatch.Draw(tx_line, rcline, Color.White)
 
         voiture.Draw(ScreenManager.SpriteBatch)

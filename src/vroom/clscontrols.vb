@@ -53,25 +53,25 @@ Public Class clscontrols
 
         ' Labels are literal text, not read from the key handling, so they must be edited by hand
         ' when bindings change. Rows are 20 px apart at 0.75 scale, and sections are 40 px apart.
-        ScreenManager.SpriteBatch.DrawString(font1, "Player 1", New Vector2(100, 80), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "UP (or PAD 1 Right Shoulder) - Speed UP", New Vector2(100, 100), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "Down (or PAD 1 Left Shoulder) - Speed Down", New Vector2(100, 120), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "Left (or PAD 1 Button A)  - Rotate Left", New Vector2(100, 140), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "Right (or PAD 1 Button X) - Rotate Right", New Vector2(100, 160), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Player 1", New Vector2(100, 80), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "UP (or PAD 1 Right Shoulder) - Speed UP", New Vector2(100, 100), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Down (or PAD 1 Left Shoulder) - Speed Down", New Vector2(100, 120), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Left (or PAD 1 Button A)  - Rotate Left", New Vector2(100, 140), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Right (or PAD 1 Button X) - Rotate Right", New Vector2(100, 160), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
 
 
-        ScreenManager.SpriteBatch.DrawString(font1, "Player 2", New Vector2(100, 200), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "Z (or PAD 2 Right Shoulder) - Speed UP", New Vector2(100, 220), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "S (or PAD 2 Left Shoulder) - Speed Down", New Vector2(100, 240), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "Q (or PAD 2 Button A)  - Rotate Left", New Vector2(100, 260), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "D (or PAD 2 Button X) - Rotate Right", New Vector2(100, 280), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Player 2", New Vector2(100, 200), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Z (or PAD 2 Right Shoulder) - Speed UP", New Vector2(100, 220), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "S (or PAD 2 Left Shoulder) - Speed Down", New Vector2(100, 240), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Q (or PAD 2 Button A)  - Rotate Left", New Vector2(100, 260), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "D (or PAD 2 Button X) - Rotate Right", New Vector2(100, 280), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
 
-        ScreenManager.SpriteBatch.DrawString(font1, "General", New Vector2(100, 320), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "F3 - Start Game", New Vector2(100, 340), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
-        ScreenManager.SpriteBatch.DrawString(font1, "F10 - Back to main menu", New Vector2(100, 360), Color.White, 0, New Vector2(0, 0), 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "General", New Vector2(100, 320), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "F3 - Start Game", New Vector2(100, 340), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "F10 - Back to main menu", New Vector2(100, 360), Color.White, 0, Vector2.Zero, 0.75F, SpriteEffects.None, 0)
 
         ' This hint is drawn at half scale, 60 px below the last row.
-        ScreenManager.SpriteBatch.DrawString(font1, "Press F10 to leave this screen", New Vector2(100, 420), Color.White, 0, New Vector2(0, 0), 0.5F, SpriteEffects.None, 0)
+        ScreenManager.SpriteBatch.DrawString(font1, "Press F10 to leave this screen", New Vector2(100, 420), Color.White, 0, Vector2.Zero, 0.5F, SpriteEffects.None, 0)
 
         MyBase.OnDraw(gameTime)
     End Sub

@@ -81,10 +81,10 @@ Public Class clsmenu
 		DrawBackGround
 		' Lines sit 20 pixels apart from y=100 at three-quarter scale, inside the manager's single
 		' Begin/End pair.
-		ScreenManager.SpriteBatch.DrawString(font1, "F1 - 1 player game", New Vector2(100F, 100F), Color.White, 0F, New Vector2(0F, 0F), 0.75F, SpriteEffects.None, 0F)
-		ScreenManager.SpriteBatch.DrawString(font1, "F2 - 2 players game", New Vector2(100F, 120F), Color.White, 0F, New Vector2(0F, 0F), 0.75F, SpriteEffects.None, 0F)
-		ScreenManager.SpriteBatch.DrawString(font1, "F5 - Controls", New Vector2(100F, 140F), Color.White, 0F, New Vector2(0F, 0F), 0.75F, SpriteEffects.None, 0F)
-		ScreenManager.SpriteBatch.DrawString(font1, "ESC - Exit Game", New Vector2(100F, 160F), Color.White, 0F, New Vector2(0F, 0F), 0.75F, SpriteEffects.None, 0F)
+		ScreenManager.SpriteBatch.DrawString(font1, "F1 - 1 player game", New Vector2(100F, 100F), Color.White, 0F, Vector2.Zero, 0.75F, SpriteEffects.None, 0F)
+		ScreenManager.SpriteBatch.DrawString(font1, "F2 - 2 players game", New Vector2(100F, 120F), Color.White, 0F, Vector2.Zero, 0.75F, SpriteEffects.None, 0F)
+		ScreenManager.SpriteBatch.DrawString(font1, "F5 - Controls", New Vector2(100F, 140F), Color.White, 0F, Vector2.Zero, 0.75F, SpriteEffects.None, 0F)
+		ScreenManager.SpriteBatch.DrawString(font1, "ESC - Exit Game", New Vector2(100F, 160F), Color.White, 0F, Vector2.Zero, 0.75F, SpriteEffects.None, 0F)
 		MyBase.OnDraw(gameTime)
 	End Sub
 End Class
