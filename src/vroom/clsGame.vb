@@ -468,7 +468,7 @@ Public Class clsGame
     End Sub
 
 
-    Protected Overrides Sub onDraw(ByVal gameTime As Microsoft.Xna.Framework.GameTime)
+    Protected Overrides Sub OnDraw(ByVal gameTime As Microsoft.Xna.Framework.GameTime)
 
         game.GraphicsDevice.Clear(Color.Black)
 
@@ -495,7 +495,7 @@ Public Class clsGame
             ScreenManager.SpriteBatch.Draw(tx_voiture2, pos_voiture2, Nothing, Color.White, MathHelper.ToRadians(Rotate_voiture2), origin, scale, SpriteEffects.None, 0)
         End If
 
-        MyBase.onDraw(gameTime)
+        MyBase.OnDraw(gameTime)
 
     End Sub
 

@@ -34,8 +34,8 @@ Public Class screenmanager
         Else
             Screen_.ScreenManager = Me
             If Screen_.State = ScreenState.Uninitialized Then
-                Screen_.[Load](Nothing)
-                ' we pass null here to just
+                Screen_.Load(Nothing)
+                ' we pass Nothing here to just
                 ' load right away
             End If
         End If
