@@ -9,7 +9,7 @@ Imports XNA_BASE1.vroom
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' One test a job of the program, each on clsmain started as vroom.mdlmain starts it.
+''' One test for each thing the program does, each on clsmain started as vroom.mdlmain starts it.
 ''' </summary>
 Public Class JobTests
 
@@ -31,7 +31,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J01_StartShowsTheMenu()
+    Public Sub StartShowsTheMenu()
         Using run As New RunningGame()
             Assert.Equal("Menu", run.Title)
             run.WaitFor(Function() run.Top.State = ScreenState.Active)
@@ -39,7 +39,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J02_OnePlayerRaceStartsOnF3AndDrives()
+    Public Sub OnePlayerRaceStartsOnF3AndDrives()
         Using run As New RunningGame()
             ' F1 held over many updates makes one race.
             Dim held As Stopwatch = Stopwatch.StartNew()
@@ -68,7 +68,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J03_TwoPlayerRaceDrivesTheBlueCarWithZQSD()
+    Public Sub TwoPlayerRaceDrivesTheBlueCarWithZQSD()
         Using run As New RunningGame()
             Dim race As clsGame = run.StartRace(Keys.F2)
             Assert.True(race.bmplayer)
@@ -82,7 +82,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J04_FinishedLapSavesTheScoreAndYesGivesTheNextTrack()
+    Public Sub FinishedLapSavesTheScoreAndYesGivesTheNextTrack()
         Dim before As Integer = If(File.Exists(RunningGame.Scores), File.ReadAllLines(RunningGame.Scores).Length, 0)
         Using run As New RunningGame()
             Dim race As clsGame = run.StartRace(Keys.F1)
@@ -117,7 +117,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J05_OffTheRoadTheSpeedDropsToHalf()
+    Public Sub OffTheRoadTheSpeedDropsToHalf()
         Using run As New RunningGame()
             run.OnUI(Sub()
                          Dim background As Texture2D = run.Game.Content.Load(Of Texture2D)("xnb\background1")
@@ -131,7 +131,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J06_AtTheWallsTheCarIsPutBackAndStops()
+    Public Sub AtTheWallsTheCarIsPutBackAndStops()
         Using run As New RunningGame()
             Dim voiture As clscar = Car(run.StartRace(Keys.F1))
             run.OnUI(Sub()
@@ -152,7 +152,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J07_TheEngineSoundsWhileTheCarMoves()
+    Public Sub TheEngineSoundsWhileTheCarMoves()
         Using run As New RunningGame()
             Dim race As clsGame = run.StartRace(Keys.F1)
             Dim engine As SoundEffectInstance = EngineSound(race)
@@ -164,7 +164,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J08_F10InARaceGoesBackToANewMenu()
+    Public Sub F10InARaceGoesBackToANewMenu()
         Using run As New RunningGame()
             Dim menu As vroom.screen = run.Top
             Dim race As clsGame = run.StartRace(Keys.F1)
@@ -177,7 +177,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J09_F5ShowsTheControlsAndF10GoesBack()
+    Public Sub F5ShowsTheControlsAndF10GoesBack()
         Using run As New RunningGame()
             Dim menu As vroom.screen = run.Top
             run.Hold(Keys.F5, Function() TypeOf run.Top Is clscontrols AndAlso run.Screens.Count = 1)
@@ -187,7 +187,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J10_EscInTheMenuEndsTheProgram()
+    Public Sub EscInTheMenuEndsTheProgram()
         Using run As New RunningGame()
             run.Press(Keys.Escape)
             Assert.True(run.Ended())
@@ -196,7 +196,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub J11_PadsAreReadThroughOneInputManager()
+    Public Sub PadsAreReadThroughOneInputManager()
         Using run As New RunningGame()
             Dim race As clsGame = run.StartRace(Keys.F1)
             Dim manager As Nuclex.Input.InputManager = CType(RunningGame.Field(race, "input"), Nuclex.Input.InputManager)
